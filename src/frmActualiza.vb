@@ -62,7 +62,7 @@ Public Class frmActualiza
 
         'Verificar que el archivo INI esté disponible
         If My.Computer.FileSystem.FileExists(sUbicAct & cArchivoIni) = False Then
-            sUbicAct = My.Application.Info.DirectoryPath
+            sUbicAct = My.Application.Info.DirectoryPath & "\"
             If My.Computer.FileSystem.FileExists(sUbicAct & cArchivoIni) = False Then
                 sUbicAct = System.IO.Path.GetTempPath
                 If My.Computer.FileSystem.FileExists(sUbicAct & cArchivoIni) = False Then
