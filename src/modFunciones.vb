@@ -147,7 +147,7 @@ L8:
             sLineas.Add("[" & sSeccion & "]")
             sLineas.Add(sClave & "=" & sValor)
         End If
-        System.IO.File.WriteAllLines(sArchivo, sLineas, System.Text.Encoding.Default)
+        System.IO.File.WriteAllBytes(sArchivo, System.Text.Encoding.Default.GetBytes(String.Join(vbCrLf, sLineas) & vbCrLf))
     End Sub
 
 End Module
