@@ -80,6 +80,14 @@ L8:
         Return sArchivo
     End Function
 
+    'Líneas del archivo INI; ninguna si no existe
+    Private Function pfwIni_Lineas(ByVal sArchivo As String) As List(Of String)
+        pfwIni_Lineas = New List(Of String)
+        If My.Computer.FileSystem.FileExists(sArchivo) Then
+            pfwIni_Lineas.AddRange(System.IO.File.ReadAllLines(sArchivo, System.Text.Encoding.Default))
+        End If
+    End Function
+
     'Línea de la sección (iSeccion) y de la clave (iClave) dentro de ella; -1 si no existen
     Private Sub pfwIni_Buscar(ByVal sLineas As List(Of String), ByVal sSeccion As String, ByVal sClave As String, ByRef iSeccion As Integer, ByRef iClave As Integer, ByRef iFin As Integer)
         Dim a As Integer
@@ -111,12 +119,8 @@ L8:
         If sArchivo = "" Or sSeccion = "" Or sClave = "" Then
             Return sDefault
         End If
-        sArchivo = pfwIni_Ruta(sArchivo)
-        If My.Computer.FileSystem.FileExists(sArchivo) = False Then
-            Return sDefault
-        End If
 
-        sLineas = New List(Of String)(System.IO.File.ReadAllLines(sArchivo, System.Text.Encoding.Default))
+        sLineas = pfwIni_Lineas(pfwIni_Ruta(sArchivo))
         pfwIni_Buscar(sLineas, sSeccion, sClave, iSeccion, iClave, iFin)
         If iClave < 0 Then
             Return sDefault
@@ -125,15 +129,13 @@ L8:
     End Function
 
     Public Sub pfwIni_Guardar(ByVal sArchivo As String, ByVal sSeccion As String, ByVal sClave As String, ByVal sValor As String, ByVal bo As Boolean)
-        Dim sLineas As New List(Of String)
+        Dim sLineas As List(Of String)
         Dim iSeccion, iClave, iFin As Integer
         If sArchivo = "" Then
             Exit Sub
         End If
         sArchivo = pfwIni_Ruta(sArchivo)
-        If My.Computer.FileSystem.FileExists(sArchivo) Then
-            sLineas.AddRange(System.IO.File.ReadAllLines(sArchivo, System.Text.Encoding.Default))
-        End If
+        sLineas = pfwIni_Lineas(sArchivo)
 
         pfwIni_Buscar(sLineas, sSeccion, sClave, iSeccion, iClave, iFin)
         If iClave >= 0 Then
