@@ -225,6 +225,7 @@ Public Class frmActualiza
             Do
                 sProf = "Act" & IIf(a > 0, Format(a, "00"), "")
                 If pfaActualizar(sTE2, sProf, sUbicAct & cArchivoIni, sIni, sAct) = True Then
+                    boPermitirSalir = True
                     Exit Sub
                 End If
                 a += 1
@@ -715,7 +716,7 @@ L8:
                         If iActAP <> 0 Then
                             subActArch(sArchivos(a), sUbicDef)
 
-                            If Mid(sArchivos(a), Len(sArchivos(a)) - 2, 3) = "EXE" Then
+                            If UCase(Mid(sArchivos(a), Len(sArchivos(a)) - 2, 3)) = "EXE" Then
                                 'Verificar si se tiene que ejecutar el archivo
                                 sTitulo = UCase(Mid(pfwIni_Leer(sUbicIni, sAct, "Ejecutar", ""), 1, 1))
 
@@ -955,7 +956,7 @@ L77:
         For dVerAct = dVersion - 0.1 To dVerIni Step -0.1
             sProf = sProfGrupo & Format(dVerAct * 100, "000")
 
-            If dVerAct - dVerINA > 0.01 Then
+            If dVerAct - dVerINA > -0.01 Then
                 sProfIni = sProf & ".ina"
             Else
                 sProfIni = sProf & ".ini"

@@ -157,6 +157,12 @@ Public Class ActualizaTests
         Escribir(Path.Combine(sAct, "tablas.dat"), "datos")
         Actualizar(Ini("[Act]", "NomApp=NomiExpress", "App=NomiExpress", "Version=2.7", "TipoAct=Lib", "Archivo=tablas.dat"))
         Assert.True(File.Exists(Path.Combine(sInst, "Lib", "tablas.dat")))
+
+        'La versión desde la que los archivos son .ina (NExp220) también es .ina
+        Escribir(Path.Combine(sWin, "NExp220.ina"), Ini("[NExp220]", "Ubicacion=" & sBase & "\v22\"))
+        Escribir(Path.Combine(sAct, "tablas.dat"), "datos")
+        Actualizar(Ini("[Act]", "NomApp=NomiExpress", "App=NomiExpress", "Version=2.3", "TipoAct=Lib", "Archivo=tablas.dat"))
+        Assert.True(File.Exists(Path.Combine(sBase, "v22", "Lib", "tablas.dat")))
     End Sub
 
     <Fact>
@@ -189,10 +195,13 @@ Public Class ActualizaTests
     End Sub
 
     <Fact>
-    Public Sub PasoAppDLL_VariosArchivos_RenombraLaDllx64()
+    Public Sub PasoAppDLL_VariosArchivos_RenombraLaDllx64_YEjecutaElExe()
         Escribir(Path.Combine(sAct, "uno.dll"), "uno")
         Escribir(Path.Combine(sAct, "PdfSharpx64.dll"), "pdf")
-        Assert.EndsWith("ÉXITO.", Actualizar(sEnc & Ini("TipoAct=AppDLL", "Archivo=uno.dll||PdfSharpx64.dll")))
+        File.Copy(Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "xunit.core.dll"), Path.Combine(sAct, "nueva.exe"))
+        Dim sTexto As String = Actualizar(sEnc & Ini("TipoAct=AppDLL", "Ejecutar=S", "Archivo=uno.dll||PdfSharpx64.dll||nueva.exe"))
+        Assert.EndsWith("ÉXITO.", sTexto)
+        Assert.Contains("Ejecutando : " & sInst & "\nueva.exe", sTexto)
         Assert.Equal("uno", File.ReadAllText(Path.Combine(sInst, "uno.dll")))
         Assert.Equal("pdf", File.ReadAllText(Path.Combine(sInst, "PdfSharp.dll")))
     End Sub
