@@ -219,17 +219,17 @@ Public Class frmActualiza
 
             Dim a As Long = 0
             Dim sProf As String
-            Dim sTE2 As String = ""
+            Dim sTipoAct As String = ""
 
 
             Do
                 sProf = "Act" & IIf(a > 0, Format(a, "00"), "")
-                If pfaActualizar(sTE2, sProf, sUbicAct & cArchivoIni, sIni, sAct) = True Then
+                If pfaActualizar(sTipoAct, sProf, sUbicAct & cArchivoIni, sIni, sAct) = True Then
                     boPermitirSalir = True
                     Exit Sub
                 End If
                 a += 1
-            Loop While sTE2 <> ""
+            Loop While sTipoAct <> ""
 
             pfw_Archivo_Eliminar(sUbicAct & cArchivoIni)
 
@@ -314,7 +314,7 @@ L8:
         Dim dVerIni As Double
         Dim a As Long
         Dim iActAP As Integer
-        Dim pf_TempA As String
+        Dim sProfPrograma As String
         pfaActualizar = True
 
         sTipoAct = pfwIni_Leer(sUbicIni, sAct, "TipoAct", "")
@@ -448,10 +448,10 @@ L8:
 
                         sUbicDef = pfwIni_Leer(sTitulo, "TabTarif", "Ubicacion", "")
                         If sUbicDef <> Nothing Then
-                            pf_TempA = Mid(sTitulo, 1, Len(sTitulo) - 4)
-                            sUbicApp = pfwIni_Leer(sTitulo, pf_TempA, "Ubicacion", "")
+                            sProfPrograma = Mid(sTitulo, 1, Len(sTitulo) - 4)
+                            sUbicApp = pfwIni_Leer(sTitulo, sProfPrograma, "Ubicacion", "")
                             If sUbicApp <> Nothing Then
-                                sUbicApp = sUbicApp & pf_TempA & ".exe"
+                                sUbicApp = sUbicApp & sProfPrograma & ".exe"
 
                                 If My.Computer.FileSystem.FileExists(sUbicApp) = False Then
                                     sUbicApp = ""
