@@ -306,7 +306,7 @@ L8:
         Dim sUbic As String
         Dim sVer As String
         Dim sArch As String
-        Dim sTitulo, sRespuesta As String
+        Dim sTitulo As String
         Dim sArchivos() As String = New String() {}
         Dim sError As String = "Error al cargar los datos iniciales de la actualización"
         Dim sUbicDef As String = gsPathApp
@@ -632,7 +632,6 @@ L8:
         sArch = pfwIni_Leer(sUbicIni, sAct, "Archivo", "")
         sArchivos = Split(sArch, "||", -1, CompareMethod.Text)
 
-        sRespuesta = ""
         a = 0
         Select Case sTipoAct
             Case "App"
@@ -872,10 +871,6 @@ L75:
         Else
             MsgBox(sError, MsgBoxStyle.Critical, "Actualización de Archivos")
         End If
-
-        GoTo L77
-        Resume
-L77:
 
         gsTexto = "CANCELAR"
 
