@@ -55,7 +55,7 @@ Public Class frmActualiza
     Const cSubKeyApp_eFE As String = "eFExpress_"
 
     Private Sub frmActualiza_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        On Error GoTo L8
+        On Error GoTo Errores
         Dim sError As String = "Error al buscar el archivo para actualizar"
         sUbicAct = My.Computer.FileSystem.CurrentDirectory
         pfwPath_DirVerif(sUbicAct)
@@ -69,7 +69,7 @@ Public Class frmActualiza
                     sUbicAct = System.Environment.GetEnvironmentVariable("WinDir") & "\Temp\"
                     If My.Computer.FileSystem.FileExists(sUbicAct & cArchivoIni) = False Then
                         sError = "No se puede localizar el archivo con las instrucciones para la actualización."
-                        GoTo L8
+                        GoTo Errores
                     End If
                 End If
             End If
@@ -265,7 +265,7 @@ Public Class frmActualiza
             Exit Sub
         End If
 
-L8:
+Errores:
         If Err.Number <> 0 Then
             sError &= vbCrLf & "Error # " & CStr(Err.Number) & "; " & Err.Description
         End If
@@ -301,7 +301,7 @@ L8:
     End Sub
 
     Private Function pfaActualizar(ByRef sTipoAct As String, ByVal sAct As String, ByVal sUbicIni As String, ByVal sArchivoIni As String, ByVal sProfApp As String) As Boolean
-        On Error GoTo L75
+        On Error GoTo Errores
 
         Dim sUbic As String
         Dim sVer As String
@@ -465,7 +465,7 @@ L8:
 
                     If sUbicDef = "" Then
                         sError = "No se puede ubicar la carpeta de las tablas y tarifas"
-                        GoTo L75
+                        GoTo Errores
                     End If
 
                     'Intentar con un archivo logra buscar la ubicación del otro
@@ -615,7 +615,7 @@ L8:
 
             Case Else
                 sError = "No se reconoce el tipo de actualización"
-                GoTo L75
+                GoTo Errores
         End Select
 
         If sUbicDef = "" Then
@@ -641,7 +641,7 @@ L8:
                 If My.Computer.FileSystem.FileExists(sUbicAct & sArchivos(a)) = False Then
                     sError = "NO SE PUEDE LOCALIZAR EL ARCHIVO A ACTUALIZAR."
                     tx.Text = tx.Text & vbCrLf & sError
-                    GoTo L75
+                    GoTo Errores
                 End If
 
                 Dim sVerAP2 As String = ""
@@ -748,7 +748,7 @@ L8:
                 If My.Computer.FileSystem.FileExists(sUbicAct & sArchivos(a)) = False Then
                     sError = "NO SE PUEDE LOCALIZAR EL ARCHIVO A ACTUALIZAR."
                     tx.Text = tx.Text & vbCrLf & sError
-                    GoTo L75
+                    GoTo Errores
                 End If
 
                 'Proceso de actualización normal, tambien se debe de actualizar al UBIC2 si se existe....solamente para instalacion LOCAL
@@ -765,7 +765,7 @@ L8:
                 If My.Computer.FileSystem.FileExists(sUbicAct & sArchivos(a)) = False Then
                     sError = "NO SE PUEDE LOCALIZAR EL ARCHIVO A ACTUALIZAR."
                     tx.Text = tx.Text & vbCrLf & sError
-                    GoTo L75
+                    GoTo Errores
                 End If
 
 
@@ -815,7 +815,7 @@ L8:
                 If My.Computer.FileSystem.FileExists(sUbicAct & sArchivos(a)) = False Then
                     sError = "NO SE PUEDE LOCALIZAR EL ARCHIVO A ACTUALIZAR."
                     tx.Text = tx.Text & vbCrLf & sError
-                    GoTo L75
+                    GoTo Errores
                 End If
 
                 'Actualización de archivos CFD
@@ -825,7 +825,7 @@ L8:
                 If My.Computer.FileSystem.FileExists(sUbicAct & sArchivos(a)) = False Then
                     sError = "NO SE PUEDE LOCALIZAR EL ARCHIVO A ACTUALIZAR."
                     tx.Text = tx.Text & vbCrLf & sError
-                    GoTo L75
+                    GoTo Errores
                 End If
 
                 If My.Computer.FileSystem.FileExists(sUbicDef & sArchivos(a)) = False Then
@@ -834,14 +834,14 @@ L8:
 
             Case Else
                 sError = "No se reconoce el tipo de actualización"
-                GoTo L75
+                GoTo Errores
         End Select
 
         sArchivos = Nothing
         pfaActualizar = False
         Exit Function
 
-L75:
+Errores:
 
         If Err.Number <> 0 Then
             sError &= vbCrLf & "Error # " & CStr(Err.Number) & "; " & Err.Description

@@ -43,7 +43,7 @@ Module modFunciones
     'iActAP: 1 la actualización es más reciente o no hay archivo instalado, 0 iguales, -1 la instalada es más reciente.
     'Regresa True cuando no es posible leer alguna de las versiones.
     Public Function pfw_Archivo_ActualizaInstal(ByVal sArchivoInst As String, ByVal sArchivoAct As String, ByRef iActAP As Integer, ByRef sTitulo As String) As Boolean
-        On Error GoTo L8
+        On Error GoTo Errores
         Dim vInst, vAct As Version
 
         If My.Computer.FileSystem.FileExists(sArchivoInst) = False Then
@@ -56,7 +56,7 @@ Module modFunciones
         iActAP = Math.Sign(vAct.CompareTo(vInst))
         sTitulo = "Versión instalada: " & vInst.ToString & "; versión de la actualización: " & vAct.ToString
         Return False
-L8:
+Errores:
         Return True
     End Function
 
