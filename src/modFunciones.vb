@@ -50,8 +50,8 @@ Module modFunciones
             iActAP = 1
             Return False
         End If
-        vAct = pfwArchivo_Version(sArchivoAct)
-        vInst = pfwArchivo_Version(sArchivoInst)
+        vAct = pfw_Archivo_Version(sArchivoAct)
+        vInst = pfw_Archivo_Version(sArchivoInst)
 
         iActAP = Math.Sign(vAct.CompareTo(vInst))
         sTitulo = "Versión instalada: " & vInst.ToString & "; versión de la actualización: " & vAct.ToString
@@ -60,7 +60,7 @@ Errores:
         Return True
     End Function
 
-    Private Function pfwArchivo_Version(ByVal sArchivo As String) As Version
+    Private Function pfw_Archivo_Version(ByVal sArchivo As String) As Version
         Dim fv As FileVersionInfo = FileVersionInfo.GetVersionInfo(System.IO.Path.GetFullPath(sArchivo))
         If String.IsNullOrEmpty(fv.FileVersion) Then
             Err.Raise(5, , "No se puede leer la versión del archivo: " & sArchivo)
